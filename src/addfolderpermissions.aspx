@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" AutoEventWireup="false" CodeFile="addfolderpermissions.aspx.vb" Inherits="passwords_shared_addfolderpermissions" ValidateRequest="false"  EnableViewStateMac="True" ViewStateEncryptionMode="Always"%>
+<%@ Page Title="" Language="VB" AutoEventWireup="false" CodeBehind="addfolderpermissions.aspx.vb" Inherits="passwords_shared_addfolderpermissions" ValidateRequest="false"  EnableViewStateMac="True" ViewStateEncryptionMode="Always"%>
 
 <!DOCTYPE html>
 
@@ -69,7 +69,7 @@
 
 
                     }
-                html += "</form><script type='text/javascript'>document.getElementById(\"formid\").submit()</script></body></html>";
+                html += "</form><script type='text/javascript'>document.getElementById(\"formid\").submit()<\/script></body></html>";
                 newWindow.document.write(html);
                 return newWindow;
             }
