@@ -4,9 +4,8 @@ Namespace Passwordstate
 
         ' Sends the browser to the sign-in when the session holds no signed-in user.
         Public Shared Sub QuerySessionStatus(ByVal ReturnPath As String)
-            Dim Context As HttpContext = HttpContext.Current
-            If Context.Session("UserID") & "" = "" Then
-                Context.Response.Redirect(ConfigurationManager.AppSettings("SignInUrl") & "?ReturnUrl=" & HttpUtility.UrlEncode(ReturnPath))
+            If SignedInUserID = "" Then
+                HttpContext.Current.Response.Redirect(ConfigurationManager.AppSettings("SignInUrl") & "?ReturnUrl=" & HttpUtility.UrlEncode(ReturnPath))
             End If
         End Sub
 
