@@ -114,7 +114,7 @@
             function viewSecurityGroupMembership() {
                             var listBox = $find('<%=SearchResultsListBox.ClientID%>');
                             var items = listBox.get_items();
-                            if (items.get_count() == 0) {
+                            if (items.get_count() == 0 || listBox.get_selectedItem() == null) {
                                 alert('<b>No Security Group has been selected that you wish to view.</b>');
                                 return false;
                             }

@@ -138,6 +138,7 @@ Public Class passwords_shared_addfolderpermissions
     Protected Sub SearchButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles SearchButton.Click
 
         SearchResultsListBox.Items.Clear()
+        StatusLabel.Text = "Status: "
 
         If SearchForRadioButton.SelectedValue = "User" Then
             QueryUserAccounts("SearchResultsListBox")
@@ -492,7 +493,9 @@ Public Class passwords_shared_addfolderpermissions
     End Sub
 
     Protected Sub ViewDetailsButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ViewDetailsButton.Click
-        Session("SecurityGroupID") = SearchResultsListBox.SelectedItem.Attributes("SecurityGroupID")   
+        If SearchResultsListBox.SelectedItem IsNot Nothing Then
+            Session("SecurityGroupID") = SearchResultsListBox.SelectedItem.Attributes("SecurityGroupID")   
+        End If
     End Sub
 
     Private Sub Sites_SelectedIndexChanged(ByVal sender As Object, ByVal e As RadComboBoxSelectedIndexChangedEventArgs) Handles Sites.SelectedIndexChanged
