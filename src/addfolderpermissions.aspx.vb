@@ -61,10 +61,10 @@ Public Class passwords_shared_addfolderpermissions
             Dim dt As DataTable = New DataTable
             If Session("NavigatedFromAdministration") = "True" Then
                 Dim IDs As String() = {Session("PasswordListID")}
-                dt = Passwordstate.Passwordlist.QueryPasswordListAccess_Admin(IDs)
+                dt = Passwordstate.PasswordList.QueryPasswordListAccess_Admin(IDs)
             Else
                 Dim IDs As String() = {Session("PasswordListID")}
-                dt = Passwordstate.Passwordlist.QueryPasswordListAccess(IDs)
+                dt = Passwordstate.PasswordList.QueryPasswordListAccess(IDs)
             End If
 
             If dt.Rows.Count = 0 Then
@@ -93,7 +93,7 @@ Public Class passwords_shared_addfolderpermissions
         If Session("SiteID") <> "0" Then 
             Dim dt As DataTable
             Dim IDs As String() = {""}
-            dt = Passwordstate.SiteLocation.QuerySiteLocations(IDS)
+            dt = Passwordstate.SiteLocation.QuerySiteLocations(IDs)
 
             Dim i As Integer = 0
             For Each dr as DataRow in dt.Rows
@@ -434,7 +434,7 @@ Public Class passwords_shared_addfolderpermissions
         If ExistingAccess <> "" Then
             Dim AlertMessage as string = ""
             AlertMessage = "Please be aware the following requests for access were not processed as access already exists for the Password Folder: <br /><br />"
-            AlertMessage += existingAccess
+            AlertMessage += ExistingAccess
             AlertMessage += "<br />Please modify existing access instead of trying to add new access."
             Session("AccessExistsAlert") = AlertMessage
         End If
