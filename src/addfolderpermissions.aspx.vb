@@ -68,7 +68,7 @@ Public Class passwords_shared_addfolderpermissions
             End If
 
             If dt.Rows.Count = 0 Then
-                System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " + Page.Request.Url.AbsolutePath + ", Method = " + System.Reflection.MethodBase.GetCurrentMethod.Name.ToString()
+                System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " + Page.Request.Url.AbsolutePath + ", Method = " + System.Reflection.MethodBase.GetCurrentMethod.Name
                 Response.Redirect("/error/recordnotfound.aspx", False)
 
             Else
@@ -123,7 +123,7 @@ Public Class passwords_shared_addfolderpermissions
         dt = Passwordstate.PasswordList.QueryPasswordLists(IDs)
 
         If dt.Rows.Count = 0 Then
-            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " + Page.Request.Url.AbsolutePath + ", Method = " + System.Reflection.MethodBase.GetCurrentMethod.Name.ToString()
+            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " + Page.Request.Url.AbsolutePath + ", Method = " + System.Reflection.MethodBase.GetCurrentMethod.Name
             Response.Redirect("/error/recordnotfound.aspx", False)
         Else
     
@@ -157,23 +157,22 @@ Public Class passwords_shared_addfolderpermissions
         If Not SearchTextBox.Text = "" Then
     
             Dim DisplayName As String = ""
-            Dim DisplayName2 As String = ""
     
             Dim dt As DataTable = New DataTable
             Dim SiteFound as Boolean = false
 
             If strSearchResultsListBox = "SearchResultsListBox" Then
                 If SearchTextBox.Text = "*" Then 
-                    DisplayName2 = ""
+                    DisplayName = ""
                 Else
-                    DisplayName2 = SearchTextBox.Text
+                    DisplayName = SearchTextBox.Text
                 End If
             End If
    
             If Session("NavigatedFromAdministration") = "True" Then
-                dt = Passwordstate.User.SearchForUsers(DisplayName2, false, false)
+                dt = Passwordstate.User.SearchForUsers(DisplayName, false, false)
             Else
-                dt = Passwordstate.User.SearchForUsers(DisplayName2, Session("RestrictUserSearchToCommonGroups"), false)
+                dt = Passwordstate.User.SearchForUsers(DisplayName, Session("RestrictUserSearchToCommonGroups"), false)
             End If
     
             If dt.Rows.Count = 0 Then
@@ -215,21 +214,20 @@ Public Class passwords_shared_addfolderpermissions
         If Not SearchTextBox.Text = "" Then
     
             Dim SecurityGroupName As String = ""
-            Dim SecurityGroupName2 As String = ""
 
             Dim dt As DataTable = New DataTable
             Dim SiteFound as Boolean = false
 
             If SearchTextBox.Text = "*" Then 
-                SecurityGroupName2 = ""
+                SecurityGroupName = ""
             Else
-                SecurityGroupName2 = SearchTextBox.Text
+                SecurityGroupName = SearchTextBox.Text
             End If
     
             If Session("NavigatedFromAdministration") = "True" Then
-                dt = Passwordstate.SecurityGroup.SearchForSecurityGroups(SecurityGroupName2, false)
+                dt = Passwordstate.SecurityGroup.SearchForSecurityGroups(SecurityGroupName, false)
             Else
-                dt = Passwordstate.SecurityGroup.SearchForSecurityGroups(SecurityGroupName2, Session("RestrictUserSearchToCommonGroups"))
+                dt = Passwordstate.SecurityGroup.SearchForSecurityGroups(SecurityGroupName, Session("RestrictUserSearchToCommonGroups"))
             End If
     
             If dt.Rows.Count = 0 Then
